@@ -588,9 +588,10 @@ Public Class RevitUtil
   ' Change No. :
 
   Shared Function GetArcPoint(ByVal arcList As IList(Of XYZ)) As IList(Of XYZ)
-    ' Takes the first point, a point near the middle, and the entry at Count - 3. Example: 11
-    ' entries (10 tessellated points plus the centre GetPhysicalCoor appends) give cCount 10 and
-    ' cIndex 5, so indices 0, 4 and 8 are picked. Fewer than three entries throws on the index.
+    ' Takes the first point, a point near the middle, and the last point on the arc, the entry
+    ' before the centre that GetPhysicalCoor appends. Example: 11 entries (10 tessellated points
+    ' plus the centre) give cCount 10 and cIndex 5, so indices 0, 4 and 9 are picked. Fewer than
+    ' three entries throws on the index.
     Dim newList As New List(Of XYZ)
     newList.Add(arcList(0))
     Dim cCount As Integer = arcList.Count - 1
@@ -602,7 +603,7 @@ Public Class RevitUtil
     End If
 
     newList.Add(arcList(cIndex - 1))
-    newList.Add(arcList(cCount - 1 - 1))
+    newList.Add(arcList(cCount - 1))
     Return newList
   End Function
 
@@ -1015,7 +1016,8 @@ Public Class RevitUtil
     End If
     Dim cCount As Integer = map.Count
     If map.Keys(cCount - 1) < elevation Then
-      Dim Key As String = map.Values(0)
+      ' Above the highest level, the highest one is returned.
+      Dim Key As String = map.Values(cCount - 1)
 
       Return DirectCast(revitObj.Element(Key), Level)
 
@@ -1151,7 +1153,7 @@ Public Class RevitUtil
     End Try
     If uv.U >= 0 And uv.V >= 0 Then
       angle = angle
-    ElseIf uv.U < 0 And uv.V > 0 Then
+    ElseIf uv.U < 0 And uv.V >= 0 Then
       angle = Math.PI - angle
     ElseIf uv.U <= 0 And uv.V < 0 Then
       angle = Math.PI + angle
@@ -1159,9 +1161,8 @@ Public Class RevitUtil
       angle = Math.PI * 2 - angle
     End If
 
-    ' The length is rounded to a whole number, with halves going to even: 2.5 gives 2 and 3.5
-    ' gives 4.
-    Return Math.Round(r)
+    ' The length is rounded to RoundPrecision places.
+    Return Math.Round(r, RoundPrecision)
   End Function
 
 
@@ -1483,8 +1484,9 @@ Public Class RevitUtil
         ' Parameter Start Release Z
         '--------------------------
         cParameter = framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Z_START)
-        ' Character 0 of sRelease0 drives the Z release, character 1 drives Y, and character 2
-        ' drives X. Example: "RFF" sets Z to 1 and sets Y and X to 0.
+        ' sRelease0 holds the start releases and sRelease1 the end ones. Character 0 drives the Z
+        ' release, character 1 drives Y, and character 2 drives X. Example: "RFF" sets Z to 1 and
+        ' sets Y and X to 0.
         If cParameter IsNot Nothing Then
           framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_TYPE_I).[Set](iValue)
           framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Z_START).[Set](ReleaseValue(sRelease0(0)))
@@ -1511,7 +1513,7 @@ Public Class RevitUtil
         cParameter = framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Z_END)
         If cParameter IsNot Nothing Then
           framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_TYPE_J).[Set](iValue)
-          framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Z_END).[Set](ReleaseValue(sRelease0(0)))
+          framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Z_END).[Set](ReleaseValue(sRelease1(0)))
         End If
 
         ' Parameter end Release Y
@@ -1520,7 +1522,7 @@ Public Class RevitUtil
         cParameter = framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Y_END)
         If cParameter IsNot Nothing Then
           framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_TYPE_J).[Set](iValue)
-          framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Y_END).[Set](ReleaseValue(sRelease0(1)))
+          framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_Y_END).[Set](ReleaseValue(sRelease1(1)))
         End If
 
         ' Parameter End Release X
@@ -1529,7 +1531,7 @@ Public Class RevitUtil
         cParameter = framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_X_END)
         If cParameter IsNot Nothing Then
           framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_TYPE_J).[Set](iValue)
-          framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_X_END).[Set](ReleaseValue(sRelease0(2)))
+          framing.GetAnalyticalModel().Parameter(BuiltInParameter.RELEASE_ROTATION_X_END).[Set](ReleaseValue(sRelease1(2)))
         End If
 
       End If
@@ -2370,7 +2372,15 @@ Public Class RevitUtil
   Shared Function SetGSAIDToMemberAndElement(ByRef e As FamilyInstance, ByRef GSAID As String, Optional bSetIfBlank As Boolean = False) As Boolean
     Dim oParameter As Parameter = Nothing
 
-    ' Only the member reference parameter is written here. A GSAID of Nothing returns False.
+    ' The element reference is written, or else the member reference, the order in which
+    ' FindGSAID reads them. A GSAID of Nothing returns False.
+    If GSAID IsNot Nothing Then
+      If IsFraming(e).Equals(True) Then
+        oParameter = GetParameter(e, GSAParameter.GSA_Element_Reference_F)
+      Else
+        oParameter = GetParameter(e, GSAParameter.GSA_Element_Reference_C)
+      End If
+    End If
     If GSAID IsNot Nothing AndAlso oParameter Is Nothing Then
       If IsFraming(e).Equals(True) Then
         oParameter = GetParameter(e, GSAParameter.GSA_Member_Reference_F)
@@ -2832,7 +2842,7 @@ Public Class RevitUtil
     Dim SecondaryKey As String = ""
     Dim PrimaryValue As String = ""
     Dim Key As String
-    For i As Integer = 1 To CS
+    For i As Integer = 0 To CS
 
       Dim sSecNum As Integer
       bSectionFound = False
@@ -2844,7 +2854,7 @@ Public Class RevitUtil
           Key = GetRealDesc(sectionDesc)
           ' Every section with a description is listed in NewSecMap, whether mapped or not.
           NewSecMap.Add(Key)
-          Dim sUsage As Pellenex.Gsa.DotNetHelpers.GsaComUtil.SectionUsage = m_gsaObj.SectionUsageType(ELOrMe, i, strVer, strInc, bMemberType)
+          Dim sUsage As Pellenex.Gsa.DotNetHelpers.GsaComUtil.SectionUsage = m_gsaObj.SectionUsageType(ELOrMe, sSecNum, strVer, strInc, bMemberType)
           If sUsage.Equals(Pellenex.Gsa.DotNetHelpers.GsaComUtil.SectionUsage.FRAMING) OrElse sUsage.Equals(Pellenex.Gsa.DotNetHelpers.GsaComUtil.SectionUsage.COLUMN) Then
             Dim sFamilyname As String = m_gsaObj.SectionToRevitFamily(sectionDesc, sUsage, sSecName, bSectionFound, bIsCatalog)
             If bSectionFound.Equals(False) Then

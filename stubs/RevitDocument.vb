@@ -58,12 +58,22 @@ Namespace Autodesk.Revit.DB
     Friend Shared Sub Bind(e As Element, def As Definition, binding As ElementBinding)
       If e.Category Is Nothing OrElse TypeOf e Is ElementType OrElse TypeOf e Is Family Then Return
       If Not binding.Categories.Contains(e.Category) Then Return
-      If e.m_parameters.Any(Function(p) p.Definition Is def) Then Return
+      If e.m_parameters.Any(Function(p) SameDefinition(p.Definition, def)) Then Return
       e.m_parameters.Add(New Parameter(def, StorageType.String))
     End Sub
 
+    ' Shared definitions are the same when their GUIDs are, wherever they were read from.
+    Friend Shared Function SameDefinition(a As Definition, b As Definition) As Boolean
+      Return a Is b OrElse (TypeOf a Is ExternalDefinition AndAlso TypeOf b Is ExternalDefinition AndAlso DirectCast(a, ExternalDefinition).GUID = DirectCast(b, ExternalDefinition).GUID)
+    End Function
+
+    ' A family is named after its file; the path may use either separator.
+    Private Shared Function FamilyNameOf(fileName As String) As String
+      Return Path.GetFileNameWithoutExtension(fileName.Replace("\"c, Path.DirectorySeparatorChar))
+    End Function
+
     Public Function LoadFamily(fileName As String, ByRef family As Family) As Boolean
-      Dim familyName As String = Path.GetFileNameWithoutExtension(fileName)
+      Dim familyName As String = FamilyNameOf(fileName)
       If Elements.OfType(Of Family)().Any(Function(f) f.Name = familyName) OrElse Not File.Exists(fileName) Then Return False
       family = ReadFamily(fileName, Nothing, Nothing)
       Return True
@@ -75,7 +85,7 @@ Namespace Autodesk.Revit.DB
 
     Public Function LoadFamilySymbol(fileName As String, name As String, options As IFamilyLoadOptions, ByRef symbol As FamilySymbol) As Boolean
       If Not File.Exists(fileName) Then Return False
-      Dim familyName As String = Path.GetFileNameWithoutExtension(fileName)
+      Dim familyName As String = FamilyNameOf(fileName)
       Dim family As Family = Elements.OfType(Of Family)().FirstOrDefault(Function(f) f.Name = familyName)
       Dim existing As FamilySymbol = Nothing
       If family IsNot Nothing Then existing = family.Symbols.Cast(Of FamilySymbol)().FirstOrDefault(Function(s) s.Name = name)
@@ -112,7 +122,7 @@ Namespace Autodesk.Revit.DB
       If typeName IsNot Nothing Then types = types.Where(Function(t) t(0).Trim() = typeName).ToList()
       If types.Count = 0 AndAlso typeName IsNot Nothing Then Return Nothing
       If family Is Nothing Then
-        family = New Family With {.Name = Path.GetFileNameWithoutExtension(fileName), .FamilyCategory = category}
+        family = New Family With {.Name = FamilyNameOf(fileName), .FamilyCategory = category}
         AddElement(family)
       End If
       For Each fields As String() In types
@@ -345,7 +355,7 @@ Namespace Autodesk.Revit.DB
 
     ' Binds the definition: every element of the bound categories, present and later, gets it.
     Public Function Insert(key As Definition, binding As ElementBinding) As Boolean
-      If m_document.Bindings.Any(Function(b) b.Key Is key) Then Return False
+      If m_document.Bindings.Any(Function(b) Document.SameDefinition(b.Key, key)) Then Return False
       m_document.Bindings.Add(New KeyValuePair(Of Definition, ElementBinding)(key, binding))
       For Each e As Element In m_document.Elements
         Document.Bind(e, key, binding)
