@@ -96,7 +96,7 @@ Namespace Autodesk.Revit.DB
       End If
       Dim loaded As Family = ReadFamily(fileName, name, family)
       If loaded Is Nothing Then Return False
-      symbol = loaded.Symbols.Cast(Of FamilySymbol)().First(Function(s) s.Name = name)
+      symbol = loaded.Symbols.Cast(Of FamilySymbol)().Last(Function(s) s.Name = name)
       If existing IsNot Nothing AndAlso overwrite Then
         For Each p As Parameter In symbol.m_parameters
           existing.Parameter(p.Definition.Name).Set(p.AsDouble())
