@@ -3484,6 +3484,13 @@ Public Class RevitUtil
 
       Dim rowIndex As Integer
       rowIndex = dgData.CurrentCell.RowIndex
+      ' A row bound to the table goes with its own table row, which takes it off the grid too:
+      ' the table's index need not be the grid's once rows were added or sorted.
+      Dim pRowView As DataRowView = TryCast(dgData.Rows(rowIndex).DataBoundItem, DataRowView)
+      If pRowView IsNot Nothing Then
+        pRowView.Row.Delete()
+        Return
+      End If
       dgData.Rows.RemoveAt(rowIndex)
       dtable.Rows(rowIndex).Delete()
     Catch ex As Exception
