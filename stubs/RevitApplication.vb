@@ -10,24 +10,20 @@ Namespace Autodesk.Revit.DB.Structure
     Beam
     Brace
     Column
-    Footing
   End Enum
 
   Public Enum AnalyticalElementSelector
     StartOrBase
     EndOrTop
-    Whole
   End Enum
 
   Public Enum AnalyticalCurveType
     RawCurves
-    ActiveCurves
   End Enum
 
   Public Enum AnalyticalCurveSelector
     StartPoint
     EndPoint
-    WholeCurve
   End Enum
 
   Public Class AnalyticalModelSelector
@@ -139,7 +135,7 @@ Namespace Autodesk.Revit.ApplicationServices
     Public Property SharedParametersFilename As String
 
     Public Function NewProjectDocument(templateFileName As String) As Document
-      Return New Document(Me)
+      Return New Document()
     End Function
 
     Public Function GetLibraryPaths() As IDictionary(Of String, String)

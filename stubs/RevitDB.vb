@@ -46,7 +46,6 @@ Namespace Autodesk.Revit.DB
     INVALID
     PG_MATERIALS
     PG_GEOMETRY
-    PG_CONSTRAINTS
   End Enum
 
   Public Enum ParameterType
@@ -239,12 +238,6 @@ Namespace Autodesk.Revit.DB
       m_list = list
     End Sub
 
-    Public ReadOnly Property Size As Integer
-      Get
-        Return m_list.Count
-      End Get
-    End Property
-
     Public Function ForwardIterator() As ParameterSetIterator
       Return New ParameterSetIterator(m_list)
     End Function
@@ -397,12 +390,6 @@ Namespace Autodesk.Revit.DB
       m_list.Add(e)
       Return True
     End Function
-
-    Public ReadOnly Property Size As Integer
-      Get
-        Return m_list.Count
-      End Get
-    End Property
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
       Return m_list.GetEnumerator()

@@ -18,10 +18,8 @@ Namespace Autodesk.Revit.DB
     Public ReadOnly Property Settings As New Settings()
     Public ReadOnly Property Create As Autodesk.Revit.Creation.Document
     Public ReadOnly Property ParameterBindings As BindingMap
-    Public ReadOnly Property Application As Autodesk.Revit.ApplicationServices.Application
 
-    Friend Sub New(app As Autodesk.Revit.ApplicationServices.Application)
-      Application = app
+    Friend Sub New()
       Create = New Autodesk.Revit.Creation.Document(Me)
       ParameterBindings = New BindingMap(Me)
       Dim basePoint As New BasePoint With {.Category = Settings.Categories(BuiltInCategory.OST_ProjectBasePoint)}
