@@ -1112,7 +1112,7 @@ Public Class RevitUtil
     Dim x As Double = System.Math.Abs(n.X / (System.Math.Sqrt(System.Math.Pow(n.X, 2) + System.Math.Pow(n.Y, 2) + System.Math.Pow(n.Z, 2))))
     Dim y As Double = System.Math.Abs(n.Y / (System.Math.Sqrt(System.Math.Pow(n.X, 2) + System.Math.Pow(n.Y, 2) + System.Math.Pow(n.Z, 2))))
     Dim z As Double = System.Math.Abs(n.Z / (System.Math.Sqrt(System.Math.Pow(n.X, 2) + System.Math.Pow(n.Y, 2) + System.Math.Pow(n.Z, 2))))
-    If x > 0.0001 OrElse y > 0.0001 OrElse z > 0.0001 Then Return True
+    If z > tol AndAlso (x > tol OrElse y > tol) Then Return True
     Return False
   End Function
 
@@ -1293,7 +1293,7 @@ Public Class RevitUtil
 
       Dim axis As New XYZ(0, 0, 1) ' axis does not depend on the plan view. This axis is the Z axis for the model
       newAngle -= angle
-      Dim line As Line = Rvtapp.Application.Create.NewLineBound(origin, axis)
+      Dim line As Line = Rvtapp.Application.Create.NewLineBound(origin, origin + axis)
       Dim bResult As Boolean = lpoint.Rotate(line, newAngle)
       Return bResult
     End If
@@ -1315,7 +1315,6 @@ Public Class RevitUtil
       Dim newAngle As Double = dBeta * Math.PI / 180 ' based on the angle from the Sofistik .StB file
       Dim value As Double = oParam.AsDouble ' gets the current value from the parameter
       If DotNetHelpers.Utils.IsApproxEqual(newAngle, value, 0.01) = False Then
-        newAngle += value
         If (oParam.IsReadOnly.Equals(False)) Then
           oParam.[Set](newAngle) ' updates the value back to the parameter.
           Return True
@@ -1585,8 +1584,8 @@ Public Class RevitUtil
         If cEndLevel IsNot Nothing AndAlso Not cEndLevel.IsReadOnly Then
           cEndLevel.[Set](sLevel.Id)
         End If
-        Dim cStartOffsetValue As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END1_ELEVATION)
-        Dim cEndOffsetValue As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_ELEVATION)
+        Dim cStartOffsetValue As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_ELEVATION)
+        Dim cEndOffsetValue As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END1_ELEVATION)
         Dim cEndLevelId As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.FAMILY_BASE_LEVEL_PARAM)
         If cEndLevelId IsNot Nothing AndAlso Not cEndLevelId.IsReadOnly Then
           cEndLevelId.[Set](eLevel.Id)
@@ -2045,7 +2044,7 @@ Public Class RevitUtil
       If pDef Is Nothing Then
         ' Definitions are created as Text, which is why the setters in this class write values
         ' as strings.
-        cGroup.Definitions.Create([cStr], Autodesk.Revit.DB.ParameterType.Text, Visible)
+        cGroup.Definitions.Create([cStr], Autodesk.Revit.DB.ParameterType.Text, Visible, strGuid)
         pDef = cGroup.Definitions.Item([cStr])
       End If
 

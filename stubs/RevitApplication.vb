@@ -81,7 +81,9 @@ End Namespace
 Namespace Autodesk.Revit.Creation
 
   Public Class Application
+    ' A line of zero length is refused.
     Public Function NewLineBound(start As XYZ, [end] As XYZ) As Line
+      If ([end] - start).GetLength() < 0.000001 Then Throw New ArgumentException("The line is too short.")
       Return New Line(start, [end])
     End Function
 

@@ -474,7 +474,14 @@ Namespace Autodesk.Revit.DB
     Public Property Point As XYZ
     Public Property Rotation As Double
 
+    ' Turns the element in plan about the axis line, which must be vertical: the point moves
+    ' about the line unless it lies on it. Any other axis is refused.
     Public Function Rotate(axis As Line, angle As Double) As Boolean
+      Dim a As XYZ = axis.EndPoint(0)
+      Dim d As XYZ = axis.EndPoint(1) - a
+      If Math.Abs(d.X) > 0.000001 OrElse Math.Abs(d.Y) > 0.000001 Then Return False
+      Dim x As Double = Point.X - a.X, y As Double = Point.Y - a.Y
+      Point = New XYZ(a.X + x * Math.Cos(angle) - y * Math.Sin(angle), a.Y + x * Math.Sin(angle) + y * Math.Cos(angle), Point.Z)
       Rotation += angle
       Return True
     End Function

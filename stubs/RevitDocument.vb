@@ -318,8 +318,8 @@ Namespace Autodesk.Revit.DB
       m_list.Add(def)
     End Sub
 
-    Public Function Create(name As String, type As ParameterType, visible As Boolean) As Definition
-      Dim def As New ExternalDefinition With {.GUID = Guid.NewGuid(), .Name = name, .ParameterType = type, .Visible = visible}
+    Public Function Create(name As String, type As ParameterType, visible As Boolean, ByRef guid As Guid) As Definition
+      Dim def As New ExternalDefinition With {.GUID = guid, .Name = name, .ParameterType = type, .Visible = visible}
       m_file.Append(String.Join(ControlChars.Tab, "PARAM", def.GUID.ToString(), name, m_group.Name, visible.ToString()))
       m_list.Add(def)
       Return def

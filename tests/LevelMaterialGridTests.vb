@@ -34,6 +34,7 @@ Public Class LevelMaterialGridTests
     Dim line As Grid = RevitUtil.CreateGridLine_Line(2, 1, 10, Math.PI / 2, m.UiApp, gsa)
     ModelHelper.AssertXYZ(New XYZ(2 * f, f, 0), line.Curve.EndPoint(0))
     ModelHelper.AssertXYZ(New XYZ(2 * f, 11 * f, 0), line.Curve.EndPoint(1))
+    Assert.Null(RevitUtil.CreateGridLine_Line(2, 1, 0, 0, m.UiApp, gsa))
     Dim arcGrid As Grid = RevitUtil.CreateGridLine_Arc(1, 0, 0, Math.PI, 5, m.UiApp, gsa)
     Dim arc As Arc = DirectCast(arcGrid.Curve, Arc)
     ModelHelper.AssertXYZ(New XYZ(6 * f, 0, 0), arc.EndPoint(0))

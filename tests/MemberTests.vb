@@ -12,8 +12,8 @@ Public Class MemberTests
     Dim beam As FamilyInstance = m.Beam(New XYZ(0, 0, 12), New XYZ(20, 0, 23))
     Assert.Equal(StructuralType.Beam, beam.StructuralType)
     Assert.Equal(m.Level(10).Id, beam.Parameter(BuiltInParameter.INSTANCE_REFERENCE_LEVEL_PARAM).AsElementId())
-    Assert.Equal(2, beam.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END1_ELEVATION).AsDouble(), 9)
-    Assert.Equal(3, beam.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_ELEVATION).AsDouble(), 9)
+    Assert.Equal(2, beam.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_ELEVATION).AsDouble(), 9)
+    Assert.Equal(3, beam.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END1_ELEVATION).AsDouble(), 9)
     ModelHelper.AssertXYZ(New XYZ(20, 0, 23), Ends(beam)(1))
     Dim arcBeam As FamilyInstance = m.Beam(New XYZ(0, 0, 10), New XYZ(10, 10, 10), pMid:=New XYZ(10 - 10 / Math.Sqrt(2), 10 / Math.Sqrt(2), 10))
     Dim arc As Arc = DirectCast(DirectCast(arcBeam.Location, LocationCurve).Curve, Arc)
@@ -62,16 +62,20 @@ Public Class MemberTests
   Public Sub OrientationIsSetAndReadBackInDegrees()
     Dim m As New ModelHelper(0, 10)
     Dim beam As FamilyInstance = m.Beam(New XYZ(0, 0, 10), New XYZ(20, 0, 10))
-    Dim column As FamilyInstance = m.Column(New XYZ(0, 0, 0), New XYZ(0, 0, 10))
+    Dim column As FamilyInstance = m.Column(New XYZ(3, 4, 0), New XYZ(3, 4, 10))
     Dim slanted As FamilyInstance = m.Column(New XYZ(0, 0, 0), New XYZ(4, 0, 10))
     Assert.Equal(0, RevitUtil.OrientationAngle(column), 9)
     Assert.True(RevitUtil.UpdateImpotrOrientation(m.UiApp, beam, 30))
     Assert.Equal(30, RevitUtil.OrientationAngle(beam), 9)
     Assert.False(RevitUtil.UpdateImpotrOrientation(m.UiApp, beam, 30))
+    ' The angle written is the new one, not the new one added to the old.
+    Assert.True(RevitUtil.UpdateImpotrOrientation(m.UiApp, beam, 50))
+    Assert.Equal(50, RevitUtil.OrientationAngle(beam), 9)
     Dim beta As Double = 45
     Assert.True(RevitUtil.UpdateImpotrOrientation(m.UiApp, column, beta))
     Assert.Equal(135, beta)
     Assert.Equal(45, RevitUtil.OrientationAngle(column), 9)
+    ModelHelper.AssertXYZ(New XYZ(3, 4, 0), DirectCast(column.Location, LocationPoint).Point)
     Assert.False(RevitUtil.UpdateVerticalColumnOrientation(column, 135.1, m.UiApp))
     Assert.True(RevitUtil.UpdateImpotrOrientation(m.UiApp, slanted, 60))
     Assert.Equal(60, RevitUtil.OrientationAngle(slanted), 9)
@@ -80,7 +84,7 @@ Public Class MemberTests
     Dim locked As Parameter = beam.Parameter(BuiltInParameter.STRUCTURAL_BEND_DIR_ANGLE)
     locked.IsReadOnly = True
     Assert.False(RevitUtil.UpdateOrientation(locked, 90))
-    Assert.Equal(30, RevitUtil.OrientationAngle(beam), 9)
+    Assert.Equal(50, RevitUtil.OrientationAngle(beam), 9)
   End Sub
 
   <Fact>

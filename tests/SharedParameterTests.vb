@@ -60,6 +60,11 @@ Public Class SharedParameterTests
     Dim column As FamilyInstance = m.Members().Cast(Of FamilyInstance)().First(Function(e) RevitUtil.IsColumn(e))
     Assert.NotNull(beam.Parameter("GSA Element Reference"))
     Assert.Null(column.Parameter("GSA Element Reference"))
+    ' The parameter is created under its own GUID, so it is found by it and not created again.
+    Dim guid As Guid = RevitUtil.GetUIDFromParameter(G.GSA_Element_Reference_F)
+    Assert.True(RevitUtil.IsSharedParameterExist(m.UiApp, guid, BuiltInCategory.OST_StructuralFraming))
+    Assert.NotNull(beam.Parameter(guid))
+    Assert.False(RevitUtil.CreateSharedParameter(m.UiApp, "GSAParameter_Framing", G.GSA_Element_Reference_F, BuiltInCategory.OST_StructuralFraming, True, guid))
     RevitUtil.CreateSharedParameterColumn(m.UiApp, False)
     Assert.NotNull(column.Parameter("GSA Member Reference"))
     Assert.Null(m.Level(0).Parameter("GSA Grid Plane"))
