@@ -3212,7 +3212,7 @@ Public Class RevitUtil
             iCol = 0
             iRowNum = 0
             bRowCompleted = False
-            If iRowNum > 0 AndAlso bDescFound = False AndAlso bFamTypFound = False AndAlso bFamFound = False Then
+            If bFirstLineReading.Equals(False) AndAlso bDescFound = False AndAlso bFamTypFound = False AndAlso bFamFound = False Then
               MessageBox.Show(" File is not is correct format. Make sure first row should have value GSA_Section_Description, Revit_Family_Type,Revit_Family ")
               Return False
             End If
@@ -3286,7 +3286,7 @@ Public Class RevitUtil
 
                         ' Rows.Find needs a primary key on dtable. Otherwise it throws, and the
                         ' catch below reports the import as failed.
-                        Dim tempRow As DataRow = dtable.Rows.Find(row(0))
+                        Dim tempRow As DataRow = dtable.Rows.Find(pData(0))
                         If tempRow IsNot Nothing Then
                           tempRow(1) = pData(1)
                           tempRow(2) = pData(2)
@@ -3334,10 +3334,11 @@ Public Class RevitUtil
 
   Shared Function PasteClipboard(ByRef grdFraming As System.Windows.Forms.DataGridView, ByRef dtable As DataTable) As Boolean
     Try
-      ' Clipboard text is split only on line feeds.
+      ' Clipboard text is split on carriage returns and line feeds, so CR LF line ends leave empty
+      ' lines, which the loop below skips.
       Dim data As String = System.Windows.Forms.Clipboard.GetText()
       ' split the data by new line
-      Dim rows As String() = data.Split(New Char() {ControlChars.Lf})
+      Dim rows As String() = data.Split(New Char() {ControlChars.Cr, ControlChars.Lf})
       Dim addedCount As Integer = 1
       Dim buffer As String
       Dim row As DataRow

@@ -6,7 +6,7 @@ Public Class FamilyTests
   <Fact>
   Public Sub LoadFamilySymbolFromTheLibrary()
     Dim m As New ModelHelper(0)
-    Assert.EndsWith("steel\", RevitUtil.FindFile(m.UiApp, "UB.rfa"))
+    Assert.Equal(IO.Path.Combine(ModelHelper.DataDir, "library", "steel") & "\", RevitUtil.FindFile(m.UiApp, "UB.rfa"))
     Assert.Null(RevitUtil.FindFile(m.UiApp, "Gone.rfa"))
     Dim name As String = "UB203x133x30", uid As String = Nothing
     Assert.True(RevitUtil.LoadFamilySymbol(m.UiApp, name, "UB.rfa", "UB", uid, U.FRAMING, False))

@@ -4,20 +4,28 @@ Imports System.Windows.Forms
 ' are answered as a person would, with xdotool typing into them.
 Public Class GridTests
 
-  Private Shared Sub Xdotool(args As String)
+  Private Shared Function Xdotool(args As String) As Boolean
     Using p As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool " & args) With {.UseShellExecute = False})
       p.WaitForExit()
+      Return p.ExitCode = 0
     End Using
-  End Sub
+  End Function
 
-  ' Waits for the window with the title, then types the text into it and presses Return.
-  Private Shared Function Answer(title As String, text As String) As Task
-    Return Task.Run(Sub()
-                      Xdotool($"search --sync --onlyvisible --name ""^{title}$"" windowfocus --sync")
-                      Threading.Thread.Sleep(300)
-                      If text IsNot Nothing Then Xdotool($"type --delay 20 ""{text}""")
-                      Xdotool("key Return")
-                    End Sub)
+  ' Waits for the window with the title, then types the text into it and presses Return; False
+  ' when no such window shows. A message box is found by its OK button, which only it has.
+  ' xdotool gives up when a window goes while it searches, so the search is tried again.
+  Private Shared Function AnswerWindow(title As String, text As String) As Boolean
+    Dim deadline As Date = Date.Now.AddSeconds(20)
+    Do Until Xdotool($"search --sync --onlyvisible --name ""^{title}$"" windowfocus --sync")
+      If Date.Now > deadline Then Return False
+    Loop
+    Threading.Thread.Sleep(300)
+    If text IsNot Nothing Then Xdotool($"type --delay 20 ""{text}""")
+    Return Xdotool("key Return")
+  End Function
+
+  Private Shared Function Answer(title As String, text As String) As Task(Of Boolean)
+    Return Task.Run(Function() AnswerWindow(title, text))
   End Function
 
   Private Shared Function Grid(table As DataTable, ByRef form As Form) As DataGridView
@@ -41,14 +49,14 @@ Public Class GridTests
   <Fact>
   Public Sub ExportWritesTheHeaderAndEveryRow()
     Dim form As Form = Nothing
-    Dim view As DataGridView = Grid(Table({"STD%R%0.4%0.2", "UB203x133x30", "UB"}, {"CAT UC UC203", "UC203x203x46", "UC"}), form)
+    Dim view As DataGridView = Grid(Table({"STD%R%0.4%0.2", "UB203x133x30", "UB"}, {"CAT UC UC203", "UC203x203x46", "UC, ""rolled"""}), form)
     Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "export-test.csv")
     IO.File.Delete(path)
-    Dim answered As Task = Answer("Save file", path)
+    Dim answered As Task(Of Boolean) = Answer("Save file", path)
     Assert.True(RevitUtil.ExportCSV(view))
-    answered.Wait()
+    Assert.True(answered.Result)
     form.Close()
-    Assert.Equal({"GSA_Section_Description,Revit_Family_Type,Revit_Family", "STD%R%0.4%0.2,UB203x133x30,UB", "CAT UC UC203,UC203x203x46,UC"}, IO.File.ReadAllLines(path))
+    Assert.Equal({"GSA_Section_Description,Revit_Family_Type,Revit_Family", "STD%R%0.4%0.2,UB203x133x30,UB", "CAT UC UC203,UC203x203x46,""UC, """"rolled"""""""}, IO.File.ReadAllLines(path))
   End Sub
 
   Private Shared Function Rows(table As DataTable) As String()
@@ -61,17 +69,19 @@ Public Class GridTests
     Dim dt As DataTable = Table({"A", "TA", "FA"}, {"B", "TB", "FB"})
     Dim view As DataGridView = Grid(dt, form)
     Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "import-test.csv")
-    IO.File.WriteAllLines(path, {"GSA_Section_Description,Revit_Family_Type,Revit_Family", "B,TB2,FB2", "C,TC,FC"})
-    Dim answered As Task = Answer("Open File Dialog", path)
+    ' The header's columns in another order; a quoted field holds a comma.
+    IO.File.WriteAllLines(path, {"Revit_Family,GSA_Section_Description,Revit_Family_Type", "FB2,B,TB2", """FC, """"x"""""",C,TC"})
+    Dim answered As Task(Of Boolean) = Answer("Open File Dialog", path)
     Assert.True(RevitUtil.ImportCSV(dt, view))
-    answered.Wait()
-    Assert.Equal({"A|TA|FA", "B|TB2|FB2", "C|TC|FC"}, Rows(dt))
+    Assert.True(answered.Result)
+    Assert.Equal({"A|TA|FA", "B|TB2|FB2", "C|TC|FC, ""x"""}, Rows(dt))
     Assert.Equal(4, view.Rows.Count)
 
+    ' A first line without the header names is refused with a message.
     IO.File.WriteAllLines(path, {"Description,Type,Family", "D,TD,FD"})
-    answered = Answer("Open File Dialog", path)
-    Assert.True(RevitUtil.ImportCSV(dt, view))
-    answered.Wait()
+    answered = Task.Run(Function() AnswerWindow("Open File Dialog", path) AndAlso AnswerWindow("OK", Nothing))
+    Assert.False(RevitUtil.ImportCSV(dt, view))
+    Assert.True(answered.Result)
     form.Close()
     Assert.Equal(3, dt.Rows.Count)
   End Sub
@@ -81,10 +91,10 @@ Public Class GridTests
     Dim form As Form = Nothing
     Dim dt As DataTable = Table({"A", "TA", "FA"}, {"B", "TB", "FB"})
     Dim view As DataGridView = Grid(dt, form)
-    Clipboard.SetText("B" & vbTab & "TB2" & vbTab & "FB2" & vbLf & "C,TC,FC" & vbLf & "D,TD" & vbLf)
-    Dim answered As Task = Answer("", Nothing)
+    Clipboard.SetText("B" & vbTab & "TB2" & vbTab & "FB2" & vbCrLf & "C,TC,FC" & vbLf & "D,TD" & vbCrLf)
+    Dim answered As Task(Of Boolean) = Answer("OK", Nothing)
     Assert.True(RevitUtil.PasteClipboard(view, dt))
-    answered.Wait()
+    Assert.True(answered.Result)
     form.Close()
     Assert.Equal({"A|TA|FA", "B|TB2|FB2", "C|TC|FC"}, Rows(dt))
   End Sub

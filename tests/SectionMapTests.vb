@@ -1,4 +1,4 @@
-' Job 20: section number bookkeeping, and the CSV and file helpers.
+' Job 20: section number bookkeeping.
 Public Class SectionMapTests
 
   <Fact>
@@ -30,28 +30,5 @@ Public Class SectionMapTests
     Assert.True(RevitUtil.CompareList(New List(Of Integer) From {1, 2, 3}, New List(Of Integer) From {3, 1, 2}))
     Assert.False(RevitUtil.CompareList(New List(Of Integer) From {1, 2}, New List(Of Integer) From {1, 2, 2}))
     Assert.False(RevitUtil.CompareList(New List(Of Integer) From {1, 4}, New List(Of Integer) From {1, 2}))
-  End Sub
-
-  <Fact>
-  Public Sub CsvRowsRoundTripAndFilesAreFound()
-    Dim path As String = IO.Path.GetTempFileName()
-    Dim written As New CsvRow From {"plain", "a,b", "say ""hi""", ""}
-    Using writer As New CsvFileWriter(path)
-      writer.WriteRow(written)
-      writer.WriteRow(New CsvRow From {"x"})
-    End Using
-    Assert.Equal("plain,""a,b"",""say """"hi"""""",", IO.File.ReadAllLines(path)(0))
-    Dim read As New CsvRow
-    Using reader As New CsvFileReader(path)
-      Assert.True(reader.ReadRow(read))
-      Assert.Equal(written.ToArray(), read.ToArray())
-      Assert.True(reader.ReadRow(read))
-      Assert.Equal({"x"}, read.ToArray())
-      Assert.False(reader.ReadRow(read))
-    End Using
-    IO.File.Delete(path)
-    Dim library As String = IO.Path.Combine(ModelHelper.DataDir, "library")
-    Assert.Equal(IO.Path.Combine(library, "steel"), Utils.SearchFile(library, "UC.rfa"))
-    Assert.Null(Utils.SearchFile(library, "Gone.rfa"))
   End Sub
 End Class
