@@ -250,12 +250,13 @@ Public Class RevitUtil
     ' strings empty.
     bFamilyFound = False
     revitFamily = ""
+    Dim cn As SQLiteConnection = Nothing
     Try
 
       Dim source As String = "data source= " + gsObj.MappingPath
 
       Dim GsrRvtdataSet As New DataSet
-      Dim cn As New SQLiteConnection(source)
+      cn = New SQLiteConnection(source)
       cn.Open()
       Dim da As SQLiteDataAdapter = Nothing
       Dim cmd As SQLiteCommand = Nothing
@@ -283,6 +284,9 @@ Public Class RevitUtil
       End If
 
     Catch ex As Exception
+    Finally
+      ' The connection is closed on every path, a failed query included.
+      If cn IsNot Nothing Then cn.Close()
     End Try
     Return strRevitName
   End Function
@@ -541,7 +545,7 @@ Public Class RevitUtil
     Dim dEndY As Double = 0
     Dim dEndZ As Double = 0
 
-    If model.CanHaveRigidLinks() Then
+    If model IsNot Nothing AndAlso model.CanHaveRigidLinks() Then
       Dim endLink As Curve = Nothing
       Dim startLink As Curve = Nothing
       Try
@@ -1610,10 +1614,10 @@ Public Class RevitUtil
         Dim cNewTopLevel As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.FAMILY_TOP_LEVEL_PARAM)
 
         If cNewTopOffsetParam IsNot Nothing Then
-          cNewTopOffsetParam.[Set](pStart.Z - sLevel.Elevation)
+          cNewTopOffsetParam.[Set](pEnd.Z - eLevel.Elevation)
         End If
         If cNewTopLevel IsNot Nothing Then
-          cNewTopLevel.[Set](pEnd.Z - sLevel.Elevation)
+          cNewTopLevel.[Set](eLevel.Id)
         End If
       End If
       Dim cOrientation As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.STRUCTURAL_BEND_DIR_ANGLE)

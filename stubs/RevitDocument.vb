@@ -209,7 +209,8 @@ Namespace Autodesk.Revit.DB
         AddBuiltIn(BuiltInParameter.STRUCTURAL_BEND_DIR_ANGLE, "Cross-Section Rotation", StorageType.Double, 0.0, ParameterType.Angle)
       End If
       AddBuiltIn(BuiltInParameter.STRUCTURAL_MATERIAL_PARAM, materialName, StorageType.ElementId, ElementId.InvalidElementId, ParameterType.Material, BuiltInParameterGroup.PG_MATERIALS)
-      m_model = New AnalyticalModel(Me)
+      ' A non-structural instance has no analytical model.
+      If type <> StructuralType.NonStructural Then m_model = New AnalyticalModel(Me)
     End Sub
 
     Friend Shared Function IsVerticalCurve(curve As Curve) As Boolean

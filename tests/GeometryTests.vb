@@ -30,6 +30,12 @@ Public Class GeometryTests
     Assert.Equal(2, points.Count)
     ModelHelper.AssertXYZ(New XYZ(0, 0, 0), o1)
     Assert.False(bIsCurve)
+
+    ' A member with no analytical model gives empty lists.
+    Dim other As FamilyInstance = m.Doc.Create.NewFamilyInstance(New XYZ(0, 0, 0), beam.Symbol, m.Level(0), StructuralType.NonStructural)
+    RevitUtil.GetPhysicalCoor(other, True, o1, o2, lines, arcs, others, False)
+    Assert.Empty(lines)
+    Assert.Empty(arcs)
   End Sub
 
   <Fact>

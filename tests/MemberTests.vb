@@ -18,6 +18,9 @@ Public Class MemberTests
     Dim arcBeam As FamilyInstance = m.Beam(New XYZ(0, 0, 10), New XYZ(10, 10, 10), pMid:=New XYZ(10 - 10 / Math.Sqrt(2), 10 / Math.Sqrt(2), 10))
     Dim arc As Arc = DirectCast(DirectCast(arcBeam.Location, LocationCurve).Curve, Arc)
     ModelHelper.AssertXYZ(New XYZ(10, 0, 10), arc.Center)
+    ' Framing made as a column takes the level at its top end as its top level.
+    Dim brace As FamilyInstance = RevitUtil.CreateFamilyInstance_Framing(m.UiApp, beam.Symbol, StructuralType.Column, m.Levels, New XYZ(0, 0, 2), New XYZ(5, 0, 12), 0, True, Nothing, Nothing)
+    Assert.Equal(m.Level(10).Id, brace.Parameter(BuiltInParameter.FAMILY_TOP_LEVEL_PARAM).AsElementId())
   End Sub
 
   <Fact>
