@@ -1,4 +1,4 @@
-' Job 9: classifying members and making map keys.
+' Classifying members and making map keys.
 Public Class ClassifyTests
 
   <Fact>

@@ -1,6 +1,6 @@
 Imports U = Pellenex.Gsa.DotNetHelpers.GsaComUtil.SectionUsage
 
-' Job 10: finding, loading and sizing family types.
+' Finding, loading and sizing family types.
 Public Class FamilyTests
 
   <Fact>

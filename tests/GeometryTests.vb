@@ -1,4 +1,4 @@
-' Job 7: a member's geometry. Job 8: geometry tests.
+' A member's geometry, and the geometry tests.
 Public Class GeometryTests
 
   <Fact>

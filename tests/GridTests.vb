@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-' Jobs 22 to 24: the mapping grid, on a real DataGridView under Xvfb. Dialogs and message boxes
+' The mapping grid, on a real DataGridView under Xvfb. Dialogs and message boxes
 ' are answered as a person would, with xdotool typing into them.
 Public Class GridTests
 

@@ -1,4 +1,4 @@
-' Job 11: the nearest level. Job 12: a member's material. Job 13: grid lines from GSA grid data.
+' The nearest level, a member's material, and grid lines from GSA grid data.
 Public Class LevelMaterialGridTests
 
   <Fact>

@@ -1,6 +1,6 @@
 Imports G = Pellenex.Gsa.GsRevit.RevitUtil.GSAParameter
 
-' Job 5: a model's members, grids and levels mapped by GSA id.
+' A model's members, grids and levels mapped by GSA id.
 Public Class MapTests
 
   <Fact>

@@ -1,8 +1,8 @@
 Imports U = Pellenex.Gsa.DotNetHelpers.GsaComUtil.SectionUsage
 Imports Pellenex.Gsa.GsRevit.mappingsDataSetTableAdapters
 
-' Job 18: Revit family type from the mapping database. Job 19: unmapped sections of a GSA model.
-' Job 21: the table adapters.
+' Revit family types from the mapping database, unmapped sections of a GSA model, and the
+' table adapters.
 Public Class MappingTests
 
   Private Shared Function OpenModel() As GsaComUtil

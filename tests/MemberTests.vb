@@ -1,4 +1,4 @@
-' Job 14: orientation. Job 15: analytical offsets. Job 16: end releases. Job 17: creating members.
+' Orientation, analytical offsets, end releases, and creating members.
 Public Class MemberTests
 
   Private Shared Function Ends(e As FamilyInstance) As XYZ()

@@ -1,4 +1,4 @@
-' Job 6: a parameter found by name, and a parameter's value as text.
+' A parameter found by name, and a parameter's value as text.
 Public Class ParameterTests
 
   <Fact>

@@ -1,6 +1,6 @@
 Imports G = Pellenex.Gsa.GsRevit.RevitUtil.GSAParameter
 
-' Jobs 3 and 4: GSA references, the Explicit flag and section details stored on members, levels and grids.
+' GSA references, the Explicit flag and section details stored on members, levels and grids.
 Public Class ReferenceTests
 
   Private Shared Function Model(bEle As Boolean, ByRef beam As FamilyInstance, ByRef column As FamilyInstance) As ModelHelper

@@ -1,4 +1,4 @@
-' Job 20: section number bookkeeping.
+' Section number bookkeeping.
 Public Class SectionMapTests
 
   <Fact>

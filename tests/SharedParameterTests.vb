@@ -1,6 +1,6 @@
 Imports G = Pellenex.Gsa.GsRevit.RevitUtil.GSAParameter
 
-' Jobs 1 and 2: the GSA parameters, and creating them as shared parameters.
+' The GSA parameters, and creating them as shared parameters.
 Public Class SharedParameterTests
 
   <Fact>
