@@ -172,7 +172,6 @@ Public Class RevitUtil
 
 
     For Each ele As Element In list
-      Dim element As BasePoint = CType(ele, BasePoint)
       Dim x As Double = ele.Parameter(BuiltInParameter.BASEPOINT_EASTWEST_PARAM).AsDouble
       Dim y As Double = ele.Parameter(BuiltInParameter.BASEPOINT_NORTHSOUTH_PARAM).AsDouble
       Dim Z As Double = ele.Parameter(BuiltInParameter.BASEPOINT_ELEVATION_PARAM).AsDouble
@@ -1221,7 +1220,6 @@ Public Class RevitUtil
     Dim x_R As Double = X_center + radius * (Math.Cos(theta1))
     Dim y_R As Double = Y_center + radius * (Math.Sin(theta1))
     Dim midX As Double
-    Dim midY As Double
     Dim X_L As Double = X_center + radius * (Math.Cos(theta2))
     Dim y_L As Double = Y_center + radius * (Math.Sin(theta2))
     Dim startPnt As New XYZ(x_R, y_R, 0)
@@ -1368,7 +1366,6 @@ Public Class RevitUtil
   ''' </summary>
   Shared Function VerticalColumn(ByRef Instance As Autodesk.Revit.DB.FamilyInstance) As Boolean
     Dim placement As Location = Instance.Location
-    Dim lpoint As LocationPoint = Nothing
     If TypeOf placement Is LocationPoint Then
       Return True
     End If
@@ -1417,8 +1414,8 @@ Public Class RevitUtil
     Try
       If Instance IsNot Nothing Then
         Dim model As AnalyticalModel = Instance.GetAnalyticalModel
-        Dim dToStartOffset As XYZ = CType(Instance.GetAnalyticalModel(), AnalyticalModel).GetOffset(AnalyticalElementSelector.StartOrBase)
-        Dim dToEndOffset As XYZ = CType(Instance.GetAnalyticalModel(), AnalyticalModel).GetOffset(AnalyticalElementSelector.EndOrTop)
+        Dim dToStartOffset As XYZ = model.GetOffset(AnalyticalElementSelector.StartOrBase)
+        Dim dToEndOffset As XYZ = model.GetOffset(AnalyticalElementSelector.EndOrTop)
         ' Offsets are rewritten only when either end differs by 0.001 or more in internal units.
         ' Both ends are always written together.
         If (Not CompareXYZ(dToStartOffset, startOffset, 0.001)) OrElse (Not CompareXYZ(dToEndOffset, endOffset, 0.001)) Then
@@ -1440,8 +1437,8 @@ Public Class RevitUtil
 
       If Instance IsNot Nothing Then
 
-        Dim dToStartOffset As XYZ = CType(Instance.GetAnalyticalModel(), AnalyticalModel).GetOffset(AnalyticalElementSelector.StartOrBase)
-        Dim dToEndOffset As XYZ = CType(Instance.GetAnalyticalModel(), AnalyticalModel).GetOffset(AnalyticalElementSelector.EndOrTop)
+        Dim dToStartOffset As XYZ = Instance.GetAnalyticalModel().GetOffset(AnalyticalElementSelector.StartOrBase)
+        Dim dToEndOffset As XYZ = Instance.GetAnalyticalModel().GetOffset(AnalyticalElementSelector.EndOrTop)
         ' True only when both ends match within 0.001. A missing analytical model or any
         ' exception gives False.
         If (CompareXYZ(dToStartOffset, startOffset, 0.001)) AndAlso (CompareXYZ(dToEndOffset, endOffset, 0.001)) Then
@@ -1562,7 +1559,6 @@ Public Class RevitUtil
     Dim eLevelElevation As Double = pEnd.Z
     Dim eLevel As Level = GetNearestLevel(eLevelElevation, m_revitObj.ActiveUIDocument.Document, m_mapLevels)
 
-    Dim LevelID As ElementId = sLevel.Id
 
     Dim curve As Autodesk.Revit.DB.Curve = Nothing
     Dim myframing As Autodesk.Revit.DB.FamilyInstance = Nothing
@@ -1661,7 +1657,6 @@ Public Class RevitUtil
     ' myFrCoord replaces pStart.Z with the level elevation so the insertion point lies on
     ' sLevel.
     Dim myFrCoord As New XYZ(pStart.X, pStart.Y, sLevel.Elevation)
-    Dim myFrCoord1 As New XYZ(0.0, 0.0, 0.0)
     Dim curve As Autodesk.Revit.DB.Curve = Nothing
     Dim myframing As Autodesk.Revit.DB.FamilyInstance = Nothing
 
@@ -1749,7 +1744,7 @@ Public Class RevitUtil
               ' The rotation axis is the column's own start-to-end line, which is vertical on
               ' this branch. An arc curve fails the cast, and the swallowed exception leaves the
               ' column unrotated.
-              Dim bResult As Boolean = lpoint.Rotate(DirectCast(curve, Line), dNewAngle)
+              lpoint.Rotate(DirectCast(curve, Line), dNewAngle)
 
             End If
           Catch ex As Exception
@@ -1788,7 +1783,6 @@ Public Class RevitUtil
 
 
     Dim myFrCoord As New XYZ(pStart.X, pStart.Y, sLevel.Elevation)
-    Dim myFrCoord1 As New XYZ(0.0, 0.0, 0.0)
     Dim curve As Autodesk.Revit.DB.Curve = Nothing
     Dim myframing As Autodesk.Revit.DB.FamilyInstance = Nothing
     If bCurve Then
@@ -1863,7 +1857,7 @@ Public Class RevitUtil
               dNewAngle = dNewAngle - dCurrentAngle
               ' Same axis rule as the other overload: the line from pStart to pEnd. Any failure
               ' is swallowed and the column keeps its current rotation.
-              Dim bResult As Boolean = lpoint.Rotate(DirectCast(curve, Line), dNewAngle)
+              lpoint.Rotate(DirectCast(curve, Line), dNewAngle)
 
             End If
           Catch ex As Exception
@@ -2059,7 +2053,7 @@ Public Class RevitUtil
 
       ' Bound as an instance parameter to the single category cCategory only.
       Dim pInstance As Autodesk.Revit.DB.InstanceBinding = m_revitObj.Application.Create.NewInstanceBinding(pCat)
-      Dim bBind As Boolean = m_revitObj.ActiveUIDocument.Document.ParameterBindings.Insert(pDef, pInstance)
+      m_revitObj.ActiveUIDocument.Document.ParameterBindings.Insert(pDef, pInstance)
 
       Return True
     Else
@@ -2067,7 +2061,6 @@ Public Class RevitUtil
     End If
   End Function
   Shared Function fnDeleteSharedParameterFile() As Boolean
-    Dim cPath As String = System.Windows.Forms.Application.ExecutablePath
     Dim TempDirFile As String = System.IO.Path.GetTempPath()
     ' Must match the file name in AccessOrCreateExternalSharedParameterFile. Returns True only
     ' when the file existed and was deleted.
@@ -2084,7 +2077,6 @@ Public Class RevitUtil
   End Function
 
   Private Shared Function AccessOrCreateExternalSharedParameterFile(ByRef m_revitObj As Autodesk.Revit.UI.UIApplication, ByRef bDeleteIfExist As Boolean) As DefinitionFile
-    Dim cPath As String = System.Windows.Forms.Application.ExecutablePath
     Dim sharedParamFile As String = System.IO.Path.GetTempPath()
     ' GetTempPath already ends in a separator, so the path holds a doubled backslash, which
     ' Windows accepts. fnDeleteSharedParameterFile must use the same file name.
@@ -2201,7 +2193,6 @@ Public Class RevitUtil
     Else
       oParameter = GetParameter(family, GSAParameter.Explicit_C)
     End If
-    Dim strValue As String = Nothing
     If oParameter IsNot Nothing Then
       ' Value is written whenever the parameter exists, even if empty. True is returned only for
       ' a non-empty value.
@@ -2630,7 +2621,6 @@ Public Class RevitUtil
     Dim sSecComment As String = ""
     Dim SecMat As Integer = 0
     Dim sectionDesc As String
-    Dim bStandard As Boolean
     sSecName = ""
     sSecComment = ""
     SecMat = 0
@@ -2639,7 +2629,6 @@ Public Class RevitUtil
     Dim bIsCatalog As Boolean = False
     Dim PrimaryKey As String = ""
     Dim SecondaryKey As String = ""
-    Dim PrimaryValue As String = ""
     Dim Key As String
     ' Sections are probed by number from 1 to HighestSection, and numbers with no section are
     ' skipped.
@@ -2834,7 +2823,6 @@ Public Class RevitUtil
     Dim sSecComment As String = ""
     Dim SecMat As Integer = 0
     Dim sectionDesc As String = ""
-    Dim bStandard As Boolean = False
     sSecName = ""
     sSecComment = ""
     SecMat = 0
@@ -2843,7 +2831,6 @@ Public Class RevitUtil
     Dim bIsCatalog As Boolean = False
     Dim PrimaryKey As String = ""
     Dim SecondaryKey As String = ""
-    Dim PrimaryValue As String = ""
     Dim Key As String
     For i As Integer = 0 To CS
 
@@ -3138,7 +3125,6 @@ Public Class RevitUtil
 
     Dim iRowNum As Integer = 0
 
-    Dim strValue As String = ""
     Dim strGSADesc As String = ""
     Dim strFamTyp As String = ""
     Dim strFam As String = ""
@@ -3343,8 +3329,6 @@ Public Class RevitUtil
       Dim data As String = System.Windows.Forms.Clipboard.GetText()
       ' split the data by new line
       Dim rows As String() = data.Split(New Char() {ControlChars.Cr, ControlChars.Lf})
-      Dim addedCount As Integer = 1
-      Dim buffer As String
       Dim row As DataRow
 
       Dim aListSecDesc As New List(Of String)
