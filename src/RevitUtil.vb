@@ -167,8 +167,8 @@ Public Class RevitUtil
     ' Produces one point per element in the project base point category, built from its
     ' east/west, north/south and elevation parameters.
     Dim categoryFilter As New ElementCategoryFilter(BuiltInCategory.OST_ProjectBasePoint)
-    Dim collecter As New FilteredElementCollector(m_revitObj.ActiveUIDocument.Document)
-    Dim list As IList(Of Element) = collecter.WherePasses(categoryFilter).ToElements
+    Dim collector As New FilteredElementCollector(m_revitObj.ActiveUIDocument.Document)
+    Dim list As IList(Of Element) = collector.WherePasses(categoryFilter).ToElements
 
 
     For Each ele As Element In list
@@ -1187,14 +1187,14 @@ Public Class RevitUtil
     ' Both ends are computed first and then scaled by gsaObj.m_cfLength, so X, Y and len must
     ' share one unit, and theta is in radians. Example: start (0, 0), len 10 and theta PI/2 give
     ' an end at (0, 10) before scaling. Any failure returns Nothing.
-    Dim Start As New XYZ(X, Y, 0)
-    Dim End1 As New XYZ(x_e, y_e, 0)
-    Start *= gsaObj.m_cfLength
-    End1 *= gsaObj.m_cfLength
+    Dim startPnt As New XYZ(X, Y, 0)
+    Dim endPnt As New XYZ(x_e, y_e, 0)
+    startPnt *= gsaObj.m_cfLength
+    endPnt *= gsaObj.m_cfLength
     Try
       ' Creating grid lines
       '--------------------
-      Dim pLine As Autodesk.Revit.DB.Line = revitObj.Application.Create.NewLineBound(Start, End1)
+      Dim pLine As Autodesk.Revit.DB.Line = revitObj.Application.Create.NewLineBound(startPnt, endPnt)
       Dim pGrid As Autodesk.Revit.DB.Grid = revitObj.ActiveUIDocument.Document.Create.NewGrid(pLine)
       Return pGrid
     Catch ex As Exception
@@ -1231,8 +1231,8 @@ Public Class RevitUtil
     ' Example: theta1 0 and theta2 PI/2 put it at PI/4.
     midTheta = (theta2 + theta1) / 2
     midX = X_center + radius * (Math.Cos(midTheta))
-    Dim midY1 As Double = Y_center + radius * (Math.Sin(midTheta))
-    Dim midPnt As New XYZ(midX, midY1, 0)
+    Dim midY As Double = Y_center + radius * (Math.Sin(midTheta))
+    Dim midPnt As New XYZ(midX, midY, 0)
     midPnt *= gsaObj.m_cfLength
 
     Try
@@ -1580,9 +1580,9 @@ Public Class RevitUtil
 
       If myframing.StructuralType = StructuralType.Beam Then
 
-        Dim cEndLevel As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.INSTANCE_REFERENCE_LEVEL_PARAM)
-        If cEndLevel IsNot Nothing AndAlso Not cEndLevel.IsReadOnly Then
-          cEndLevel.[Set](sLevel.Id)
+        Dim cReferenceLevel As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.INSTANCE_REFERENCE_LEVEL_PARAM)
+        If cReferenceLevel IsNot Nothing AndAlso Not cReferenceLevel.IsReadOnly Then
+          cReferenceLevel.[Set](sLevel.Id)
         End If
         Dim cStartOffsetValue As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END0_ELEVATION)
         Dim cEndOffsetValue As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.STRUCTURAL_BEAM_END1_ELEVATION)
@@ -1690,9 +1690,9 @@ Public Class RevitUtil
         cOldLevel.[Set](sLevel.Id)
       End If
 
-      Dim nStart As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.SLANTED_COLUMN_TYPE_PARAM)
-      If nStart IsNot Nothing Then
-        nStart.[Set](2)
+      Dim cSlantedType As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.SLANTED_COLUMN_TYPE_PARAM)
+      If cSlantedType IsNot Nothing Then
+        cSlantedType.[Set](2)
       End If
 
     End If
@@ -1809,9 +1809,9 @@ Public Class RevitUtil
       If cOldLevel IsNot Nothing AndAlso Not cOldLevel.IsReadOnly Then
         cOldLevel.[Set](sLevel.Id)
       End If
-      Dim nStart As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.SLANTED_COLUMN_TYPE_PARAM)
-      If nStart IsNot Nothing Then
-        nStart.[Set](2)
+      Dim cSlantedType As Autodesk.Revit.DB.Parameter = myframing.Parameter(BuiltInParameter.SLANTED_COLUMN_TYPE_PARAM)
+      If cSlantedType IsNot Nothing Then
+        cSlantedType.[Set](2)
       End If
 
     End If
@@ -2023,7 +2023,7 @@ Public Class RevitUtil
     Dim bParam As Boolean = IsSharedParameterExist(m_revitObj, strGuid, cCategory)
     If bParam.Equals(False) Then
 
-      Dim [cStr] As String = GetNameFromParameter(pPram)
+      Dim strName As String = GetNameFromParameter(pPram)
       Dim pDef As Autodesk.Revit.DB.Definition = Nothing
       ' Opened without deleting, so groups and definitions left in the temp file by earlier runs
       ' are reused by name.
@@ -2038,12 +2038,12 @@ Public Class RevitUtil
         cGroup = pDefGroups.Item(DefGroupName)
       End If
 
-      pDef = cGroup.Definitions.Item([cStr])
+      pDef = cGroup.Definitions.Item(strName)
       If pDef Is Nothing Then
         ' Definitions are created as Text, which is why the setters in this class write values
         ' as strings.
-        cGroup.Definitions.Create([cStr], Autodesk.Revit.DB.ParameterType.Text, Visible, strGuid)
-        pDef = cGroup.Definitions.Item([cStr])
+        cGroup.Definitions.Create(strName, Autodesk.Revit.DB.ParameterType.Text, Visible, strGuid)
+        pDef = cGroup.Definitions.Item(strName)
       End If
 
       Dim pCat As Autodesk.Revit.DB.CategorySet = m_revitObj.Application.Create.NewCategorySet()
@@ -3395,12 +3395,12 @@ Public Class RevitUtil
 
               ' Rows.Find needs dtable to have a primary key. Without one it throws, and the
               ' paste reports a general failure.
-              Dim tdarow As DataRow = dtable.Rows.Find(pData(0))
+              Dim tempRow As DataRow = dtable.Rows.Find(pData(0))
 
-              If tdarow IsNot Nothing Then
-                tdarow(0) = pData(0)
-                tdarow(1) = pData(1)
-                tdarow(2) = pData(2)
+              If tempRow IsNot Nothing Then
+                tempRow(0) = pData(0)
+                tempRow(1) = pData(1)
+                tempRow(2) = pData(2)
                 iStartIndex = iStartIndex + 1
               Else
                 Try
